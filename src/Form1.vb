@@ -26,6 +26,7 @@ Public Class Form1
     ' not important, just a handy way to create a new architecture to test
     ' X-ArchE parsing
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        If connector IsNot Nothing Then connector.Stop()
         connector = New CxADLConnectorClass
         c = New SC
 
