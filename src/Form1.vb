@@ -47,7 +47,7 @@ Public Class Form1
         i = 0
         ' The tool names reply keys "URL" plus an index, so i = 0 reads "URL0", the first open
         ' document.
-        urls(i) = CType(ret.GetParameter("URL" & Format(i)), String)
+        urls(i) = ret.GetParameter("URL" & Format(i))
 
         Dim msg_to_send As CxADLMessage = New CxADLMessageClass()
 
